@@ -170,10 +170,9 @@ Module CarrierHelpers
 
                 'Set up the parameters of this connection
                 TransmissionHTTP.Method = "POST"
-                ' ContentLength counts characters, but it must equal the bytes written below. That
-                ' holds only when every character encodes to one byte. Method, ContentLength and
-                ' Proxy must all be set before GetRequestStream.
-                TransmissionHTTP.ContentLength = FMTInfo.LogBuilder.ToString.Length
+                ' ContentLength must equal the bytes written below, which the StreamWriter encodes
+                ' as UTF-8. Method, ContentLength and Proxy must all be set before GetRequestStream.
+                TransmissionHTTP.ContentLength = System.Text.Encoding.UTF8.GetByteCount(FMTInfo.LogBuilder.ToString)
                 TransmissionHTTP.ContentType = "application/x-www-form-urlencoded"
                 'check for proxy
                 If Settings.ProxyEnabled = True Then
@@ -226,8 +225,8 @@ Module CarrierHelpers
                 'Set up the parameters of this connection
                 TransmissionHTTP.Method = "POST"
                 ' Same rules as PostToUps: set all properties before GetRequestStream, and the
-                ' character count must match the bytes written.
-                TransmissionHTTP.ContentLength = FMTInfo.LogBuilder.ToString.Length
+                ' length must match the UTF-8 bytes written.
+                TransmissionHTTP.ContentLength = System.Text.Encoding.UTF8.GetByteCount(FMTInfo.LogBuilder.ToString)
                 TransmissionHTTP.ContentType = "application/x-www-form-urlencoded"
                 'check for proxy
                 If Settings.ProxyEnabled = True Then

@@ -45,6 +45,7 @@ Public Class TrackTests
         Assert.Equal("12/01/2026", CStr(shipment.Rows(0)("PickUpDate")))
         Assert.Equal("12/04/2026", CStr(shipment.Rows(0)("ScheduledDeliveryDate")))
         Assert.Equal("12:00:00", CStr(shipment.Rows(0)("ScheduledDeliveryTime")))
+        Assert.Equal("", CStr(shipment.Rows(0)("ReScheduledDeliveryDate")))
         Assert.Equal(12.5, CDbl(shipment.Rows(0)("ShipmentWeight")))
         Assert.Equal("LBS", CStr(shipment.Rows(0)("ShipmentWeightUnitOfMeasure")))
         Assert.Equal("GROUND", CStr(shipment.Rows(0)("ShipmentServiceDescription")))
@@ -140,9 +141,9 @@ Public Class TrackTests
     End Sub
 
     <Fact>
-    Public Sub ValuesReachTheRequestEscaped()
-        Dim response As TrackingResponse = Track("1Z0000000000000011", "p&w<d")
-        Assert.Contains("<Password>p&amp;w&lt;d</Password>", response.RequestXMLDoc)
+    Public Sub EscapedAndNonAsciiValuesReachTheServer()
+        Dim response As TrackingResponse = Track("1Z0000000000000011", "p&w<dé")
+        Assert.Contains("<Password>p&amp;w&lt;dé</Password>", response.RequestXMLDoc)
         Assert.Equal("250002", response.TransactionErrorCode)
     End Sub
 End Class
