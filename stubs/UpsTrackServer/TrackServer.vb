@@ -62,13 +62,12 @@ Public Class TrackServer
     ''' The body is two XML documents, an AccessRequest and a TrackRequest, one after the other.
     ''' </summary>
     Private Function Reply(ByVal body As String) As XElement
-        Dim documents As XElement
+        Dim documents As XElement = Nothing
         Try
             documents = XElement.Parse("<Documents>" & Regex.Replace(body, "<\?xml[^>]*\?>", "") & "</Documents>")
         Catch ex As Xml.XmlException
-            Return Failure("10001", "The XML document is not well formed")
         End Try
-        If documents.Nodes.Count <> 2 OrElse documents.Elements.Count <> 2 Then Return Failure("10001", "The XML document is not well formed")
+        If documents Is Nothing OrElse documents.Nodes.Count <> 2 OrElse documents.Elements.Count <> 2 Then Return Failure("10001", "The XML document is not well formed")
 
         For Each value As XElement In _data.<AccessRequest>.Elements
             If documents.<AccessRequest>.Elements(value.Name).Value <> value.Value Then Return Failure("250002", "Invalid Authentication Information")
