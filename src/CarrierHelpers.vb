@@ -5,11 +5,9 @@ Module CarrierHelpers
 
 
     ''' <summary>
-    ''' There is no closing $, so any text that starts with five digits passes. "12345-6789" and
-    ''' "123456" both pass ValidZip, and ReturnValidZip gives "12345" for each. \d also matches
-    ''' non-ASCII Unicode digits because ECMAScript matching is not set.
+    ''' \d also matches non-ASCII Unicode digits because ECMAScript matching is not set.
     ''' </summary>
-    Private Const gc_ZipPattern = "^(\d{5})(?x)"                    ' validates for zip - ex 12345
+    Private Const gc_ZipPattern = "^(\d{5})(?x)$"                   ' validates for zip - ex 12345
     Private Const gc_Zip4Pattern = "^(\d{4})(?x)$"                  ' validates for zip4 - ex 1234
     Private Const gc_ZipPlusFourPattern = "^(\d{5})-(\d{4})(?x)$"   ' validates for zip plus four - ex 12345-1234
     ''' <summary>
@@ -142,11 +140,11 @@ Module CarrierHelpers
                 End If
 
 
-                Dim sr As System.IO.StreamReader = New System.IO.StreamReader(URIRequest.GetResponse().GetResponseStream())
-                ' The whole reply is read into memory before parsing. A reply that is not XML
-                ' throws into the Catch.
-                FMTInfo.XMLResponse.LoadXml(sr.ReadToEnd())
-                sr.Close()
+                Using sr As System.IO.StreamReader = New System.IO.StreamReader(URIRequest.GetResponse().GetResponseStream())
+                    ' The whole reply is read into memory before parsing. A reply that is not XML
+                    ' throws into the Catch.
+                    FMTInfo.XMLResponse.LoadXml(sr.ReadToEnd())
+                End Using
             Catch ex As Exception
                 ' Connection, timeout, HTTP error status and parse failures all end here.
                 ' XMLResponse is replaced with an empty document so callers never read a partly
@@ -201,9 +199,9 @@ Module CarrierHelpers
 
                 ' Get the response information from the server into a stream reader.
                 ' The response to the POSTing of this data should be in Requested Format (Default XML)
-                Dim sr As System.IO.StreamReader = New System.IO.StreamReader(TransmissionHTTP.GetResponse().GetResponseStream())
-                FMTInfo.XMLResponse.LoadXml(sr.ReadToEnd())
-                sr.Close()
+                Using sr As System.IO.StreamReader = New System.IO.StreamReader(TransmissionHTTP.GetResponse().GetResponseStream())
+                    FMTInfo.XMLResponse.LoadXml(sr.ReadToEnd())
+                End Using
             Catch ex As Exception
                 FMTInfo.IsError = True
                 FMTInfo.TransactionErrorMessage = "ERROR COMMUNICATING WITH UPS"
@@ -253,9 +251,9 @@ Module CarrierHelpers
 
                 ' Get the response information from the server into a stream reader.
                 ' The response to the POSTing of this data should be in Requested Format (Default XML)
-                Dim sr As System.IO.StreamReader = New System.IO.StreamReader(TransmissionHTTP.GetResponse().GetResponseStream())
-                FMTInfo.XMLResponse.LoadXml(sr.ReadToEnd())
-                sr.Close()
+                Using sr As System.IO.StreamReader = New System.IO.StreamReader(TransmissionHTTP.GetResponse().GetResponseStream())
+                    FMTInfo.XMLResponse.LoadXml(sr.ReadToEnd())
+                End Using
             Catch ex As Exception
                 FMTInfo.IsError = True
                 FMTInfo.TransactionErrorMessage = "ERROR COMMUNICATING WITH DHL"
@@ -271,13 +269,13 @@ Module CarrierHelpers
     '' Replace XML to ASCII strings
     Friend Function UnescapeXml(ByVal strText As String) As String
         ' Only these five named entities are replaced; numeric references such as &#38; stay.
-        ' "&amp;" goes first, so "&amp;lt;" ends as "<".
+        ' "&amp;" goes last, so "&amp;lt;" ends as "&lt;".
         If IsNothing(strText) = True Then Return ""
-        strText = strText.Replace("&amp;", "&")
         strText = strText.Replace("&lt;", "<")
         strText = strText.Replace("&gt;", ">")
         strText = strText.Replace("&apos;", "'")
         strText = strText.Replace("&quot;", Chr(34))
+        strText = strText.Replace("&amp;", "&")
         Return strText
     End Function
 
