@@ -106,12 +106,12 @@ Module CarrierHelpers
         Return System.Text.RegularExpressions.Regex.IsMatch(Text, gc_Zip4Pattern)
     End Function
 
-    Friend Sub GetFromUsps(ByVal FMTInfo As TransactionState)
+    Friend Sub GetFromUsps(ByVal Transaction As TransactionState)
         ' Does nothing if an earlier step already failed. The LogBuilder text is the entire
         ' request URL, sent as a GET.
-        If FMTInfo.IsError = False Then
+        If Transaction.IsError = False Then
             Try
-                Dim URIRequest As System.Net.WebRequest = System.Net.WebRequest.Create(FMTInfo.LogBuilder.ToString)
+                Dim URIRequest As System.Net.WebRequest = System.Net.WebRequest.Create(Transaction.LogBuilder.ToString)
                 Dim proxy As System.Net.WebProxy
                 Dim credentials As System.Net.NetworkCredential
 
@@ -143,21 +143,21 @@ Module CarrierHelpers
                 Using sr As System.IO.StreamReader = New System.IO.StreamReader(URIRequest.GetResponse().GetResponseStream())
                     ' The whole reply is read into memory before parsing. A reply that is not XML
                     ' throws into the Catch.
-                    FMTInfo.XMLResponse.LoadXml(sr.ReadToEnd())
+                    Transaction.XMLResponse.LoadXml(sr.ReadToEnd())
                 End Using
             Catch ex As Exception
                 ' Connection, timeout, HTTP error status and parse failures all end here.
                 ' XMLResponse is replaced with an empty document so callers never read a partly
                 ' loaded one. IsError then stops later sends.
-                FMTInfo.IsError = True
-                FMTInfo.TransactionErrorMessage = "ERROR COMMUNICATING WITH USPS"
-                FMTInfo.XMLResponse = New System.Xml.XmlDocument
+                Transaction.IsError = True
+                Transaction.TransactionErrorMessage = "ERROR COMMUNICATING WITH USPS"
+                Transaction.XMLResponse = New System.Xml.XmlDocument
             End Try
         End If
     End Sub
 
-    Friend Sub PostToUps(ByVal FMTInfo As TransactionState, ByVal strURL As String)
-        If FMTInfo.IsError = False Then
+    Friend Sub PostToUps(ByVal Transaction As TransactionState, ByVal strURL As String)
+        If Transaction.IsError = False Then
             Try
                 Dim TransmissionHTTP As System.Net.WebRequest = System.Net.WebRequest.Create(strURL)
                 Dim proxy As System.Net.WebProxy
@@ -170,7 +170,7 @@ Module CarrierHelpers
                 TransmissionHTTP.Method = "POST"
                 ' ContentLength must equal the bytes written below, which the StreamWriter encodes
                 ' as UTF-8. Method, ContentLength and Proxy must all be set before GetRequestStream.
-                TransmissionHTTP.ContentLength = System.Text.Encoding.UTF8.GetByteCount(FMTInfo.LogBuilder.ToString)
+                TransmissionHTTP.ContentLength = System.Text.Encoding.UTF8.GetByteCount(Transaction.LogBuilder.ToString)
                 TransmissionHTTP.ContentType = "application/x-www-form-urlencoded"
                 'check for proxy
                 If Settings.ProxyEnabled = True Then
@@ -192,7 +192,7 @@ Module CarrierHelpers
 
                 ' Write the data that is going to be posted to the server
                 HTTPWriteData = New System.IO.StreamWriter(TransmissionHTTP.GetRequestStream())
-                HTTPWriteData.Write(FMTInfo.LogBuilder.ToString)
+                HTTPWriteData.Write(Transaction.LogBuilder.ToString)
                 ' Closing the writer flushes the body. This must happen before GetResponse, or the
                 ' request is incomplete.
                 HTTPWriteData.Close()
@@ -200,18 +200,18 @@ Module CarrierHelpers
                 ' Get the response information from the server into a stream reader.
                 ' The response to the POSTing of this data should be in Requested Format (Default XML)
                 Using sr As System.IO.StreamReader = New System.IO.StreamReader(TransmissionHTTP.GetResponse().GetResponseStream())
-                    FMTInfo.XMLResponse.LoadXml(sr.ReadToEnd())
+                    Transaction.XMLResponse.LoadXml(sr.ReadToEnd())
                 End Using
             Catch ex As Exception
-                FMTInfo.IsError = True
-                FMTInfo.TransactionErrorMessage = "ERROR COMMUNICATING WITH UPS"
-                FMTInfo.XMLResponse = New System.Xml.XmlDocument
+                Transaction.IsError = True
+                Transaction.TransactionErrorMessage = "ERROR COMMUNICATING WITH UPS"
+                Transaction.XMLResponse = New System.Xml.XmlDocument
             End Try
         End If
     End Sub
 
-    Friend Sub PostToDhl(ByVal FMTInfo As TransactionState, ByVal strURL As String)
-        If FMTInfo.IsError = False Then
+    Friend Sub PostToDhl(ByVal Transaction As TransactionState, ByVal strURL As String)
+        If Transaction.IsError = False Then
             Try
                 Dim TransmissionHTTP As System.Net.WebRequest = System.Net.WebRequest.Create(strURL)
                 Dim proxy As System.Net.WebProxy
@@ -224,7 +224,7 @@ Module CarrierHelpers
                 TransmissionHTTP.Method = "POST"
                 ' Same rules as PostToUps: set all properties before GetRequestStream, and the
                 ' length must match the UTF-8 bytes written.
-                TransmissionHTTP.ContentLength = System.Text.Encoding.UTF8.GetByteCount(FMTInfo.LogBuilder.ToString)
+                TransmissionHTTP.ContentLength = System.Text.Encoding.UTF8.GetByteCount(Transaction.LogBuilder.ToString)
                 TransmissionHTTP.ContentType = "application/x-www-form-urlencoded"
                 'check for proxy
                 If Settings.ProxyEnabled = True Then
@@ -246,18 +246,18 @@ Module CarrierHelpers
 
                 ' Write the data that is going to be posted to the server
                 HTTPWriteData = New System.IO.StreamWriter(TransmissionHTTP.GetRequestStream())
-                HTTPWriteData.Write(FMTInfo.LogBuilder.ToString)
+                HTTPWriteData.Write(Transaction.LogBuilder.ToString)
                 HTTPWriteData.Close()
 
                 ' Get the response information from the server into a stream reader.
                 ' The response to the POSTing of this data should be in Requested Format (Default XML)
                 Using sr As System.IO.StreamReader = New System.IO.StreamReader(TransmissionHTTP.GetResponse().GetResponseStream())
-                    FMTInfo.XMLResponse.LoadXml(sr.ReadToEnd())
+                    Transaction.XMLResponse.LoadXml(sr.ReadToEnd())
                 End Using
             Catch ex As Exception
-                FMTInfo.IsError = True
-                FMTInfo.TransactionErrorMessage = "ERROR COMMUNICATING WITH DHL"
-                FMTInfo.XMLResponse = New System.Xml.XmlDocument
+                Transaction.IsError = True
+                Transaction.TransactionErrorMessage = "ERROR COMMUNICATING WITH DHL"
+                Transaction.XMLResponse = New System.Xml.XmlDocument
             End Try
         End If
     End Sub
