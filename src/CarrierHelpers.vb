@@ -107,11 +107,11 @@ Module CarrierHelpers
     End Function
 
     Friend Sub GetFromUsps(ByVal Transaction As TransactionState)
-        ' Does nothing if an earlier step already failed. The LogBuilder text is the entire
+        ' Does nothing if an earlier step already failed. The RequestBuilder text is the entire
         ' request URL, sent as a GET.
         If Transaction.IsError = False Then
             Try
-                Dim URIRequest As System.Net.WebRequest = System.Net.WebRequest.Create(Transaction.LogBuilder.ToString)
+                Dim URIRequest As System.Net.WebRequest = System.Net.WebRequest.Create(Transaction.RequestBuilder.ToString)
                 Dim proxy As System.Net.WebProxy
                 Dim credentials As System.Net.NetworkCredential
 
@@ -170,7 +170,7 @@ Module CarrierHelpers
                 TransmissionHTTP.Method = "POST"
                 ' ContentLength must equal the bytes written below, which the StreamWriter encodes
                 ' as UTF-8. Method, ContentLength and Proxy must all be set before GetRequestStream.
-                TransmissionHTTP.ContentLength = System.Text.Encoding.UTF8.GetByteCount(Transaction.LogBuilder.ToString)
+                TransmissionHTTP.ContentLength = System.Text.Encoding.UTF8.GetByteCount(Transaction.RequestBuilder.ToString)
                 TransmissionHTTP.ContentType = "application/x-www-form-urlencoded"
                 'check for proxy
                 If Settings.ProxyEnabled = True Then
@@ -192,7 +192,7 @@ Module CarrierHelpers
 
                 ' Write the data that is going to be posted to the server
                 HTTPWriteData = New System.IO.StreamWriter(TransmissionHTTP.GetRequestStream())
-                HTTPWriteData.Write(Transaction.LogBuilder.ToString)
+                HTTPWriteData.Write(Transaction.RequestBuilder.ToString)
                 ' Closing the writer flushes the body. This must happen before GetResponse, or the
                 ' request is incomplete.
                 HTTPWriteData.Close()
@@ -224,7 +224,7 @@ Module CarrierHelpers
                 TransmissionHTTP.Method = "POST"
                 ' Same rules as PostToUps: set all properties before GetRequestStream, and the
                 ' length must match the UTF-8 bytes written.
-                TransmissionHTTP.ContentLength = System.Text.Encoding.UTF8.GetByteCount(Transaction.LogBuilder.ToString)
+                TransmissionHTTP.ContentLength = System.Text.Encoding.UTF8.GetByteCount(Transaction.RequestBuilder.ToString)
                 TransmissionHTTP.ContentType = "application/x-www-form-urlencoded"
                 'check for proxy
                 If Settings.ProxyEnabled = True Then
@@ -246,7 +246,7 @@ Module CarrierHelpers
 
                 ' Write the data that is going to be posted to the server
                 HTTPWriteData = New System.IO.StreamWriter(TransmissionHTTP.GetRequestStream())
-                HTTPWriteData.Write(Transaction.LogBuilder.ToString)
+                HTTPWriteData.Write(Transaction.RequestBuilder.ToString)
                 HTTPWriteData.Close()
 
                 ' Get the response information from the server into a stream reader.

@@ -2,7 +2,7 @@ Imports System.Text
 Imports System.Xml
 
 Friend Class TransactionState
-    Private _logBuilder As StringBuilder
+    Private _requestBuilder As StringBuilder
     Private _isError As Boolean
     Private _xmlResponse As XmlDocument
     Private _errorMessage As String
@@ -10,7 +10,7 @@ Friend Class TransactionState
 
     Public Sub New()
         _isError = False
-        _logBuilder = New StringBuilder()
+        _requestBuilder = New StringBuilder()
         _isError = False
         _xmlResponse = New XmlDocument()
         _errorMessage = ""
@@ -65,12 +65,12 @@ Friend Class TransactionState
         End Set
     End Property
 
-    Public Property LogBuilder() As StringBuilder
+    Public Property RequestBuilder() As StringBuilder
         Get
-            Return _logBuilder
+            Return _requestBuilder
         End Get
         Set(ByVal value As StringBuilder)
-            _logBuilder = value
+            _requestBuilder = value
         End Set
     End Property
 End Class

@@ -31,17 +31,17 @@ Public Class UpsTracking
         EscapeXml(user)
         EscapeXml(pass)
         EscapeXml(TrackingNumber)
-        state.LogBuilder.Append("<?xml version=""1.0""?><AccessRequest xml:lang=""en-US"">")
-        state.LogBuilder.Append("<AccessLicenseNumber>" & license & "</AccessLicenseNumber><UserId>" & user & "</UserId><Password>" & pass & "</Password>")
-        state.LogBuilder.Append("</AccessRequest><?xml version=""1.0""?><TrackRequest xml:lang=""en-US"">")
-        state.LogBuilder.Append("<Request><RequestAction>Track</RequestAction><RequestOption>activity</RequestOption></Request>")
-        state.LogBuilder.Append("<TrackingNumber>" & TrackingNumber & "</TrackingNumber></TrackRequest>")
+        state.RequestBuilder.Append("<?xml version=""1.0""?><AccessRequest xml:lang=""en-US"">")
+        state.RequestBuilder.Append("<AccessLicenseNumber>" & license & "</AccessLicenseNumber><UserId>" & user & "</UserId><Password>" & pass & "</Password>")
+        state.RequestBuilder.Append("</AccessRequest><?xml version=""1.0""?><TrackRequest xml:lang=""en-US"">")
+        state.RequestBuilder.Append("<Request><RequestAction>Track</RequestAction><RequestOption>activity</RequestOption></Request>")
+        state.RequestBuilder.Append("<TrackingNumber>" & TrackingNumber & "</TrackingNumber></TrackRequest>")
         PostToUps(state, Url)
 
         ' A failed exchange leaves an empty document, so nothing below is found in it.
         Dim reply As XmlDocument = state.XMLResponse
         Dim response As New TrackingResponse
-        response._requestXml = state.LogBuilder.ToString
+        response._requestXml = state.RequestBuilder.ToString
         response._responseXml = reply.OuterXml
         response._successful = Value(reply, "/TrackResponse/Response/ResponseStatusCode") = "1"
         response._warningMessage = Value(reply, "/TrackResponse/Response/Error[ErrorSeverity='Warning']/ErrorDescription")
