@@ -11,7 +11,6 @@ Friend Class TransactionState
     Public Sub New()
         _isError = False
         _requestBuilder = New StringBuilder()
-        _isError = False
         _xmlResponse = New XmlDocument()
         _errorMessage = ""
         _errorCode = ""
